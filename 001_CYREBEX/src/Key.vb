@@ -1,0 +1,2 @@
+Friend NotInheritable Class Key
+End Class
