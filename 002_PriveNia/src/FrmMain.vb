@@ -384,7 +384,7 @@ Public Class FrmMain
 
         txtPath.Text = fileDialog.FileName
         If txtPath.Text.Trim.Length > 0 Then
-            strFileName = fileDialog.FileName.Trim.Substring(fileDialog.FileName.Trim.LastIndexOf("\") + 1)
+            strFileName = Path.GetFileName(fileDialog.FileName.Trim)
             If Not System.IO.File.Exists(Application.StartupPath + "\" + strFileName) Then
                 System.IO.File.Copy(txtPath.Text.Trim, Application.StartupPath + "\" + strFileName, True)
             End If
