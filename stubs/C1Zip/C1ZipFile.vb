@@ -1,6 +1,5 @@
 ' Stand-in for the zip library C1.C1Zip, which no package registry serves: only the members that
 ' PriveNia's FrmMain calls. The work itself is handed on to SharpZipLib.
-Imports System.IO
 Imports ICSharpCode.SharpZipLib.Zip
 
 Public Class C1ZipFile
