@@ -28,14 +28,6 @@ Public Class PriveNiaTests
         End Using
     End Function
 
-    Private Shared Function WaitForFile(ByVal file As String) As String
-        For i As Integer = 1 To 100
-            If IO.File.Exists(file) Then Exit For
-            Threading.Thread.Sleep(100)
-        Next
-        Return IO.File.ReadAllText(file)
-    End Function
-
     ' Job 11 with 12 and 15: the first URL fails and is logged, the second serves the update, which is
     ' uploaded, unpacked, copied over the program and started again.
     <Fact>
@@ -55,7 +47,7 @@ Public Class PriveNiaTests
         Assert.Equal(File.ReadAllBytes(Path.Combine(standIn.DataFolder, "files", "DEMOAPP[1.1.0.0].zip")),
                      File.ReadAllBytes(Path.Combine(standIn.DataFolder, "upload", "DEMOAPP[1.1.0.0].zip")))
         Assert.Contains("下载升级文件", File.ReadAllText(Path.Combine(folder, "Error.txt")))
-        Assert.Equal("DEMOAPP", WaitForFile(marker))
+        Assert.Equal("DEMOAPP", StandIn.WaitForFile(marker))
     End Sub
 
     ' Job 13: started as appManualUpdate starts it, 选择 picks a local update file. The file's name is
@@ -71,16 +63,21 @@ Public Class PriveNiaTests
         Dim start As New ProcessStartInfo(Path.Combine(folder, "PriveNia.exe"), "无 无 无 F 无")
         start.UseShellExecute = False
         Dim updater As Process = Process.Start(start)
-        Dim form As String = XDoTool("search --sync --onlyvisible --name RLEIS")
-        Threading.Thread.Sleep(1000)
-        XDoTool("key --window " & form & " Tab Tab space")
-        Dim dialog As String = XDoTool("search --sync --onlyvisible --name ^Open$")
-        XDoTool("type --window " & dialog & " " & picked)
-        XDoTool("key --window " & dialog & " Return")
-        Assert.True(StandIn.EndsByItself(updater))
+        Dim ended As Boolean
+        Try
+            Dim form As String = XDoTool("search --sync --onlyvisible --name RLEIS")
+            Threading.Thread.Sleep(1000)
+            XDoTool("key --window " & form & " Tab Tab space")
+            Dim dialog As String = XDoTool("search --sync --onlyvisible --name ^Open$")
+            XDoTool("type --window " & dialog & " " & picked)
+            XDoTool("key --window " & dialog & " Return")
+        Finally
+            ended = StandIn.EndsByItself(updater)
+        End Try
+        Assert.True(ended)
 
         Assert.Equal("MANUALAPP 1.3", File.ReadAllText(Path.Combine(folder, "doc", "MANUALAPP.txt")))
         Assert.False(File.Exists(Path.Combine(folder, "manualapp[1.3].zip")))
-        Assert.Equal("MANUALAPP", WaitForFile(marker))
+        Assert.Equal("MANUALAPP", StandIn.WaitForFile(marker))
     End Sub
 End Class

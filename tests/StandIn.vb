@@ -81,6 +81,15 @@ Public Class StandIn
         End Try
     End Function
 
+    ' The text of a file that another process writes, after waiting at most ten seconds for it.
+    Public Shared Function WaitForFile(ByVal file As String) As String
+        For i As Integer = 1 To 100
+            If IO.File.Exists(file) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Return IO.File.ReadAllText(file)
+    End Function
+
     Public Sub Dispose() Implements IDisposable.Dispose
         service.Kill()
         Directory.Delete(root, True)

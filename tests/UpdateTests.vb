@@ -128,11 +128,7 @@ Public Class UpdateTests
             Assert.True(StandIn.EndsByItself(StartedUpdater(before)))
             Assert.Equal("LANAPP 1.0.0.1", File.ReadAllText(Path.Combine(folder, "doc", "LANAPP.txt")))
             Assert.False(File.Exists(Path.Combine(folder, "LANAPP[1.0.0.1].zip")))
-            For i As Integer = 1 To 100
-                If File.Exists(marker) Then Exit For
-                Threading.Thread.Sleep(100)
-            Next
-            Assert.Equal("LANAPP", File.ReadAllText(marker))
+            Assert.Equal("LANAPP", StandIn.WaitForFile(marker))
         Finally
             File.Delete(Path.Combine(folder, "LANAPP.exe"))
             If Directory.Exists(Path.Combine(folder, "doc")) Then Directory.Delete(Path.Combine(folder, "doc"), True)
