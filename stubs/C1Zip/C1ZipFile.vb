@@ -36,6 +36,6 @@ Public Class C1ZipEntryCollection
     Public Sub ExtractFolder(ByVal folder As String)
         Dim zip As New FastZip()
         zip.Password = password
-        zip.ExtractZip(zipPath, folder.Replace("\"c, Path.DirectorySeparatorChar), Nothing)
+        zip.ExtractZip(zipPath, folder, Nothing)
     End Sub
 End Class
