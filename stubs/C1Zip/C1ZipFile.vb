@@ -8,7 +8,6 @@ Public Class C1ZipFile
     Public Property Password As String
 
     Public Sub Open(ByVal fileName As String)
-        If Not File.Exists(fileName) Then Throw New FileNotFoundException("Zip file not found.", fileName)
         zipPath = fileName
     End Sub
 
