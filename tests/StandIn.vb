@@ -19,7 +19,8 @@ Public Class StandIn
     Public Sub New()
         Directory.CreateDirectory(Path.Combine(DataFolder, "files"))
         File.WriteAllLines(Path.Combine(DataFolder, "updates.txt"), {
-            "DEMOAPP|1.1.0.0|DEMOAPP[1.1.0.0].zip|" & Url & "files/missing.zip|" & Url & "files/DEMOAPP[1.1.0.0].zip|修正若干问题|1|T"})
+            "DEMOAPP|1.1.0.0|DEMOAPP[1.1.0.0].zip|" & Url & "files/missing.zip|" & Url & "files/DEMOAPP[1.1.0.0].zip|修正若干问题|1|T",
+            "SPACEAPP|1.1|SPACE APP[1.1].zip|无||修正若干问题|1|F"})
         File.WriteAllLines(Path.Combine(DataFolder, "publicity.txt"), {"DEMOAPP|标题|正文|落款"})
         Dim start As New ProcessStartInfo(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "UpdateService.exe"), "8091 """ & DataFolder & """")
         start.UseShellExecute = False

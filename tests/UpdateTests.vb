@@ -98,13 +98,28 @@ Public Class UpdateTests
         End Try
     End Sub
 
+    ' The arguments that a started updater was given, as its command line holds them.
+    Private Shared Function UpdaterArguments(ByVal updater As Process) As String()
+        Dim words As String() = File.ReadAllText("/proc/" & updater.Id & "/cmdline").TrimEnd(ControlChars.NullChar).Split(ControlChars.NullChar)
+        Return words.Skip(Array.FindIndex(words, Function(word) word.EndsWith("PriveNia.exe")) + 1).ToArray()
+    End Function
+
+    ' Job 7: only an older version starts the updater, with the service's values, each one argument.
     <Fact>
-    Public Sub NoUpdaterIsStartedWhenTheLocalVersionIsNotOlder()
+    Public Sub UpdaterIsStartedForAnOlderVersionOnlyWithEachValueOneArgument()
         Dim before As Integer() = UpdaterIds()
         Assert.False(update.appUpdate("C001", "DEMOAPP", "1.1.0.0", "F", "", False))
         Assert.False(update.appUpdate("C001", "DEMOAPP", "2.0", "F", "", False))
         Assert.False(update.appUpdate("C001", "NOSUCHAPP", "1.0.0.0", "F", "", False))
         Assert.Equal(before, UpdaterIds())
+
+        Assert.True(update.appUpdate("C001", "SPACEAPP", "1.0", "", "", False))
+        Dim started As Process = StartedUpdater(before)
+        Try
+            Assert.Equal({"无", "无", "SPACE APP[1.1].zip", "F", "无"}, UpdaterArguments(started))
+        Finally
+            started.Kill()
+        End Try
     End Sub
 
     <Fact>

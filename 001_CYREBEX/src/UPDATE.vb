@@ -231,7 +231,7 @@ Public Class UPDATE
                 If strUploadToServer.Trim().Length = 0 Then strUploadToServer = "F"
                 If strServerPath.Trim().Length = 0 Then strServerPath = "无"
                 If strVersionFileName.Trim().Length = 0 Then strVersionFileName = "无"
-                Process.Start(strDirectory & "\PriveNia.exe", strPath & " " & strVersionFileName & " " & strFileNameFox & " " & strUploadToServer & " " & strServerPath)
+                Process.Start(strDirectory & "\PriveNia.exe", ArgumentList(strPath, strVersionFileName, strFileNameFox, strUploadToServer, strServerPath))
                 Return True
             Else
                 MsgBox("未找到文件 PriveNia.exe,不能进行自动升级!", MsgBoxStyle.Critical, "系统提示")
@@ -252,7 +252,7 @@ Public Class UPDATE
             If strServerPath.Trim().Length = 0 Then strServerPath = "无"
             Dim strDirectory As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
             If File.Exists(strDirectory & "\PriveNia.exe") Then
-                Process.Start(strDirectory & "\PriveNia.exe", "无 无 无 " & strUploadToServer & " " & strServerPath)
+                Process.Start(strDirectory & "\PriveNia.exe", ArgumentList("无", "无", "无", strUploadToServer, strServerPath))
                 Return True
             Else
                 MsgBox("未找到文件 PriveNia.exe,不能进行自动升级!", MsgBoxStyle.Critical, "系统提示")
@@ -271,7 +271,7 @@ Public Class UPDATE
         Try
             Dim strDirectory As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
             If File.Exists(strDirectory & "\PriveNia.exe") Then
-                Process.Start(strDirectory & "\PriveNia.exe", strDownloadurl & " 无 " & strFileName & " " & "F" & " " & "无")
+                Process.Start(strDirectory & "\PriveNia.exe", ArgumentList(strDownloadurl, "无", strFileName, "F", "无"))
                 Return True
             Else
                 MsgBox("未找到文件 PriveNia.exe,不能进行自动升级!", MsgBoxStyle.Critical, "系统提示")
@@ -291,16 +291,24 @@ Public Class UPDATE
         Dim strDirectory As String = System.IO.Path.GetDirectoryName(System.Reflection.Assembly.GetExecutingAssembly().Location)
         Dim strFileName As String = "UpTest.txt"
         Dim strFilePath As String = strDirectory & "\" & strFileName
-        If Not File.Exists(strFilePath) Then
-            File.WriteAllText(strFilePath, "测试上传", System.Text.Encoding.GetEncoding("gb2312"))
-        End If
-
         Try
+            If Not File.Exists(strFilePath) Then
+                File.WriteAllText(strFilePath, "测试上传", System.Text.Encoding.GetEncoding("gb2312"))
+            End If
+
             Dim wc As WebClient = New WebClient
             wc.UploadFile(strServerPath & strFileName, "put", strFilePath)
             Return True
         Catch ex As Exception
             Return False
         End Try
+    End Function
+
+    ''' <summary>
+    ''' PriveNia.exe 的启动参数: 每个值加引号(按命令行规则转义其中的引号和反斜杠), 含空格或引号的值仍是一个参数
+    ''' </summary>
+    Private Shared Function ArgumentList(ByVal ParamArray values() As String) As String
+        Return String.Join(" ", values.Select(Function(v) """" & System.Text.RegularExpressions.Regex.Replace(
+            System.Text.RegularExpressions.Regex.Replace(v, "(\\*)""", "$1$1\"""), "(\\+)$", "$1$1") & """"))
     End Function
 End Class
