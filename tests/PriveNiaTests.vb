@@ -28,18 +28,40 @@ Public Class PriveNiaTests
         End Using
     End Function
 
-    ' Job 11 with 12 and 15: the first URL fails and is logged, the second serves the update, which is
-    ' uploaded, unpacked, copied over the program and started again.
+    ' A server on a free port that answers one request with the start of a chunked file and then drops the connection.
+    Private Shared Function DroppingServer() As Sockets.TcpListener
+        Dim server As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        server.Start()
+        server.BeginAcceptTcpClient(Sub(result)
+                                        Using client As Sockets.TcpClient = server.EndAcceptTcpClient(result)
+                                            Dim request As New StreamReader(client.GetStream())
+                                            While request.ReadLine() <> ""
+                                            End While
+                                            Dim answer As Byte() = System.Text.Encoding.ASCII.GetBytes("HTTP/1.1 200 OK" & vbCrLf &
+                                                "Transfer-Encoding: chunked" & vbCrLf & vbCrLf & "800" & vbCrLf & New String("x"c, 1024))
+                                            client.GetStream().Write(answer, 0, answer.Length)
+                                        End Using
+                                    End Sub, Nothing)
+        Return server
+    End Function
+
+    ' Job 11 with 12 and 15: the first URL breaks off in the middle of the download and is logged, the
+    ' second serves the update, which is uploaded, unpacked, copied over the program and started again.
     <Fact>
     Public Sub UpdateFromSecondUrlIsUploadedUnpackedCopiedAndStarted()
         Dim folder As String = UpdaterCopy()
         Dim marker As String = Path.Combine(folder, "started.txt")
         standIn.MakeUpdate("DEMOAPP", "1.1.0.0", marker)
 
-        Dim start As New ProcessStartInfo(Path.Combine(folder, "PriveNia.exe"), StandIn.Url & "files/missing.zip " & StandIn.Url &
-                                          "files/DEMOAPP[1.1.0.0].zip DEMOAPP[1.1.0.0].zip T " & StandIn.Url & "upload/")
+        Dim first As Sockets.TcpListener = DroppingServer()
+        Dim start As New ProcessStartInfo(Path.Combine(folder, "PriveNia.exe"), "http://127.0.0.1:" & CType(first.LocalEndpoint, IPEndPoint).Port &
+                                          "/DEMOAPP[1.1.0.0].zip " & StandIn.Url & "files/DEMOAPP[1.1.0.0].zip DEMOAPP[1.1.0.0].zip T " & StandIn.Url & "upload/")
         start.UseShellExecute = False
-        Assert.True(StandIn.EndsByItself(Process.Start(start)))
+        Try
+            Assert.True(StandIn.EndsByItself(Process.Start(start)))
+        Finally
+            first.Stop()
+        End Try
 
         Assert.True(File.Exists(Path.Combine(folder, "DEMOAPP.exe")))
         Assert.Equal("DEMOAPP 1.1.0.0", File.ReadAllText(Path.Combine(folder, "doc", "DEMOAPP.txt")))
@@ -51,14 +73,15 @@ Public Class PriveNiaTests
     End Sub
 
     ' Job 13: started as appManualUpdate starts it, 选择 picks a local update file. The file's name is
-    ' typed in lower case, since xdotool types into a window without the shift key.
+    ' typed in lower case, since xdotool types into a window without the shift key. It has no version
+    ' in brackets, so its whole name, upper-cased, names the program that is started again.
     <Fact>
     Public Sub ManualUpdateFromAPickedFile()
         Dim folder As String = UpdaterCopy()
         Dim marker As String = Path.Combine(folder, "started.txt")
-        standIn.MakeUpdate("MANUALAPP", "1.3", marker)
-        Dim picked As String = Path.Combine(StandIn.NewFolder(), "manualapp[1.3].zip")
-        File.Move(Path.Combine(standIn.DataFolder, "files", "MANUALAPP[1.3].zip"), picked)
+        standIn.MakeUpdate("MANUALAPP.ZIP", "1.3", marker)
+        Dim picked As String = Path.Combine(StandIn.NewFolder(), "manualapp.zip")
+        File.Move(Path.Combine(standIn.DataFolder, "files", "MANUALAPP.ZIP[1.3].zip"), picked)
 
         Dim start As New ProcessStartInfo(Path.Combine(folder, "PriveNia.exe"), "无 无 无 F 无")
         start.UseShellExecute = False
@@ -76,8 +99,8 @@ Public Class PriveNiaTests
         End Try
         Assert.True(ended)
 
-        Assert.Equal("MANUALAPP 1.3", File.ReadAllText(Path.Combine(folder, "doc", "MANUALAPP.txt")))
-        Assert.False(File.Exists(Path.Combine(folder, "manualapp[1.3].zip")))
-        Assert.Equal("MANUALAPP", StandIn.WaitForFile(marker))
+        Assert.Equal("MANUALAPP.ZIP 1.3", File.ReadAllText(Path.Combine(folder, "doc", "MANUALAPP.ZIP.txt")))
+        Assert.False(File.Exists(Path.Combine(folder, "manualapp.zip")))
+        Assert.Equal("MANUALAPP.ZIP", StandIn.WaitForFile(marker))
     End Sub
 End Class

@@ -54,7 +54,7 @@ Public Class FrmMain
 
         Me.strLocalPath = Application.StartupPath + "\" + strFileName
 
-        lblVersion.Text = "从旧版本升级至新版本 (" + Me.strLocalPath.Substring(strLocalPath.LastIndexOf("[") + 1, strLocalPath.LastIndexOf("]") - strLocalPath.LastIndexOf("[") - 1) + ")"
+        lblVersion.Text = "从旧版本升级至新版本 (" + Me.strLocalPath.Substring(strLocalPath.LastIndexOf("[") + 1, Math.Max(strLocalPath.LastIndexOf("]") - strLocalPath.LastIndexOf("[") - 1, 0)) + ")"
         lblInfo.Text = "正在下载文件: " & strFileName + " ,请稍后..."
 
         bgw.RunWorkerAsync()
@@ -83,7 +83,7 @@ Public Class FrmMain
             Dim oldUpdatePath As String = Application.StartupPath + "\"
 
             '如果服务器地址为空或者为"无",则不从远程路径下载升级文件
-            If (strRemotePath.Trim.Contains("http://")) AndAlso Not downLoadFile(strRemotePath) AndAlso ((strBackupRemotePath.Trim.Length > 0) And (Not (strBackupRemotePath.Trim = "无")) And (Not downLoadFile(strBackupRemotePath))) Then
+            If (strRemotePath.Trim.Contains("http://")) AndAlso Not downLoadFile(strRemotePath) AndAlso ((strBackupRemotePath.Trim.Length = 0) OrElse (strBackupRemotePath.Trim = "无") OrElse (Not downLoadFile(strBackupRemotePath))) Then
                 If MsgBox("自动下载升级文件失败! 是否转到网站手动下载升级文件?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "系统提示") = MsgBoxResult.Yes Then
                     System.Diagnostics.Process.Start("http://www.softvendor.example/download" & Me.strAppName & ".aspx")
                 End If
@@ -156,7 +156,7 @@ Public Class FrmMain
 
     Private Function uploadFile() As Boolean
         Try
-            lblInfo.Text = "正在上传文件: " & strFileName + " ,请稍后..."
+            Me.Invoke(New MethodInvoker(Sub() lblInfo.Text = "正在上传文件: " & strFileName + " ,请稍后..."))
             Dim delegate1 As New DownLaodTextDg(AddressOf Me.DownLoadText)
 
             Dim uriString As New Uri(strServerPath + strFileName)
@@ -194,8 +194,8 @@ Public Class FrmMain
             Me.Invoke(delegate1, intLocalLength, CInt(intLength), 100, 0, True)
 
             Dim webResp As HttpWebResponse = CType(myWebReq.GetResponse(), System.Net.HttpWebResponse)
-            webResp.Close()
             Dim strState As String = webResp.StatusCode.ToString().Trim().ToUpper
+            webResp.Close()
             If (strState = "CREATED") Or (strState = "OK") Then
                 Return True
             Else
@@ -208,10 +208,12 @@ Public Class FrmMain
     End Function
 
     Private Function downLoadFile(ByVal strDownLoadUrl As String) As Boolean
+        Dim myWebResp As HttpWebResponse = Nothing
+        Dim readStream As Stream = Nothing
         Try
             Dim delegate1 As New DownLaodTextDg(AddressOf Me.DownLoadText)
             Dim myWebReq As HttpWebRequest = CType(WebRequest.Create(strDownLoadUrl), HttpWebRequest)
-            Dim myWebResp As HttpWebResponse = CType(myWebReq.GetResponse(), System.Net.HttpWebResponse)
+            myWebResp = CType(myWebReq.GetResponse(), System.Net.HttpWebResponse)
 
             Dim t As System.Diagnostics.Stopwatch = New System.Diagnostics.Stopwatch()
             Dim speend As Integer = 0 '保存进度条的变量
@@ -220,7 +222,7 @@ Public Class FrmMain
             Me.Invoke(delegate1, intLength, 0, 0, 0, True)
 
             Dim mystream As Stream = myWebResp.GetResponseStream()
-            Dim readStream As Stream = New FileStream(strLocalPath, FileMode.Create)
+            readStream = New FileStream(strLocalPath, FileMode.Create)
 
             Dim size As Long = 0 '保存长度
             Dim zc As Long = 0 '辅助长度
@@ -237,7 +239,7 @@ Public Class FrmMain
                 If i = 200 Then
                     t.Stop()
                     speed = (size - zc) / (t.ElapsedMilliseconds / 1000) '主要观察到下载速度的变动很快 
-                    speend = CType(CType(size, Double) / CType(intLength, Double) * 100, Integer)
+                    If intLength > 0 Then speend = CType(CType(size, Double) / CType(intLength, Double) * 100, Integer) '服务器未给出长度(-1)时不计算进度
                     Me.Invoke(delegate1, intLength, CInt(size), speend, speed, True)
                     zc = size
                     i = 0
@@ -254,6 +256,10 @@ Public Class FrmMain
         Catch ex As Exception
             WriteErrorTextNew("下载升级文件", ex.ToString.Trim)
             Return False
+        Finally
+            '下载中途出错时也关闭文件和响应, 备用路径才能重新写入同一文件
+            If readStream IsNot Nothing Then readStream.Close()
+            If myWebResp IsNot Nothing Then myWebResp.Close()
         End Try
     End Function
 
