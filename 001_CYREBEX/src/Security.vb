@@ -18,13 +18,12 @@ Public Class Security
     Public Function Encrypt(ByVal strValue As String, Optional ByVal strEncrKey As String = "CHANGEME") As String
         Try
             Dim byKey() As Byte = System.Text.Encoding.UTF8.GetBytes(strEncrKey.Substring(0, 8))
-            Dim DEStemp() As Byte = New Byte() {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8}
-            Dim inputByteArray() As Byte = System.Text.Encoding.UTF8.GetBytes(strValue)
+            Dim byIV() As Byte = New Byte() {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8}
             Dim des As New DESCryptoServiceProvider()
-            Dim inputByteArray1() As Byte = System.Text.Encoding.UTF8.GetBytes(strValue)
+            Dim inputByteArray() As Byte = System.Text.Encoding.UTF8.GetBytes(strValue)
             Dim ms As New System.IO.MemoryStream()
-            Dim cs As New CryptoStream(ms, des.CreateEncryptor(byKey, DEStemp), CryptoStreamMode.Write)
-            cs.Write(inputByteArray1, 0, inputByteArray1.Length)
+            Dim cs As New CryptoStream(ms, des.CreateEncryptor(byKey, byIV), CryptoStreamMode.Write)
+            cs.Write(inputByteArray, 0, inputByteArray.Length)
             cs.FlushFinalBlock()
             Return Convert.ToBase64String(ms.ToArray)
         Catch
@@ -38,13 +37,12 @@ Public Class Security
     Public Function Decrypt(ByVal strValue As String, Optional ByVal strEncrKey As String = "CHANGEME") As String
         Try
             Dim byKey As Byte() = System.Text.Encoding.UTF8.GetBytes(strEncrKey.Substring(0, 8))
-            Dim DEStemp As Byte() = New Byte() {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8}
-            Dim inputByteArray As Byte() = System.Text.Encoding.UTF8.GetBytes(strValue)
+            Dim byIV As Byte() = New Byte() {&H1, &H2, &H3, &H4, &H5, &H6, &H7, &H8}
             Dim des As New DESCryptoServiceProvider()
-            Dim inputByteArray1 As Byte() = Convert.FromBase64String(strValue)
+            Dim inputByteArray As Byte() = Convert.FromBase64String(strValue)
             Dim ms As New System.IO.MemoryStream()
-            Dim cs As New CryptoStream(ms, des.CreateDecryptor(byKey, DEStemp), CryptoStreamMode.Write)
-            cs.Write(inputByteArray1, 0, inputByteArray1.Length)
+            Dim cs As New CryptoStream(ms, des.CreateDecryptor(byKey, byIV), CryptoStreamMode.Write)
+            cs.Write(inputByteArray, 0, inputByteArray.Length)
             cs.FlushFinalBlock()
             Return System.Text.Encoding.UTF8.GetString(ms.ToArray())
         Catch
@@ -104,7 +102,6 @@ L0:
     End Function
 
     Friend Shared Function GetSerialNumberHard(ByVal strSSTNo As String, ByVal strSSTName As String, ByVal dtNow As Date) As String
-        Dim strTemp As String
         Dim key() As Char = {"B", "C", "E", "F", "G", "H", "J", "K", "M", "P", "Q", "R", "T", "V", "W", "X", "Y", "2", "3", "4", "6", "7", "8", "9"}
         Dim tmpBytes1() As Byte = GetHash(strSSTNo.Trim)
         Dim tmpBytes2() As Byte = GetHash(strSSTName.Trim)
@@ -120,7 +117,6 @@ L0:
         For Each t As Byte In tmpBytes1
             sb.Append(key(t Mod key.Length))
         Next
-        strTemp = sb.ToString
-        Return strTemp
+        Return sb.ToString
     End Function
 End Class
