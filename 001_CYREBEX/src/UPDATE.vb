@@ -1,15 +1,6 @@
 Imports System.IO
 Imports System.Net
 
-
-Imports System.Runtime.InteropServices
-
-
-Imports System.Web
-Imports System.Web.Services
-Imports System.Web.Services.Protocols
-Imports System.Reflection
-
 Public Class UPDATE
     ''' <summary>
     ''' 获取RLIS自动升级程序升级信息，格式为最新版本|更新URL|更新文件名称
@@ -27,9 +18,7 @@ Public Class UPDATE
                 Return Nothing
             End If
 
-            Dim strTemp() As String = strNewInfo.Split(New Char() {"|"})
-
-            Return strTemp
+            Return strNewInfo.Split(New Char() {"|"})
         Catch ex As Exception
             Return Nothing
         End Try
@@ -157,14 +146,12 @@ Public Class UPDATE
         Try
             Dim wsds As New CYREBEX.Service
             wsds.Timeout = 15000
-            Dim strRes As String = String.Empty
-            strRes = wsds.getPublicity(strCmpNo, strAppName)
+            Dim strRes As String = wsds.getPublicity(strCmpNo, strAppName)
             If strRes Is Nothing Then
                 Return Nothing
             End If
 
-            Dim strTemp() As String = strRes.Split(New Char() {"|"})
-            Return strTemp
+            Return strRes.Split(New Char() {"|"})
         Catch ex As Exception
             Return Nothing
         End Try
@@ -179,8 +166,7 @@ Public Class UPDATE
         Try
             Dim wsds As New CYREBEX.Service
             wsds.Timeout = 15000
-            Dim strRes As String = String.Empty
-            strRes = wsds.getPublicity(strCmpNo, strAppName)
+            Dim strRes As String = wsds.getPublicity(strCmpNo, strAppName)
             If strRes Is Nothing Then
                 Return ""
             End If
@@ -209,9 +195,9 @@ Public Class UPDATE
             End If
 
             Dim strNewVersion As String = strInfo(0)
-            Dim strFileNameFox As String = strInfo(1) '更新文件名
+            Dim strUpdateFileName As String = strInfo(1) '更新文件名
             Dim strPath As String = strInfo(2)
-            Dim strVersionFileName As String = strInfo(3)
+            Dim strBackupPath As String = strInfo(3)
             Dim strFileContent As String = strInfo(4)
             Dim strRegime As String = strInfo(5)
             Dim ifUpdateFox As String = strInfo(6)
@@ -230,8 +216,8 @@ Public Class UPDATE
             If File.Exists(strDirectory & "\PriveNia.exe") Then
                 If strUploadToServer.Trim().Length = 0 Then strUploadToServer = "F"
                 If strServerPath.Trim().Length = 0 Then strServerPath = "无"
-                If strVersionFileName.Trim().Length = 0 Then strVersionFileName = "无"
-                Process.Start(strDirectory & "\PriveNia.exe", ArgumentList(strPath, strVersionFileName, strFileNameFox, strUploadToServer, strServerPath))
+                If strBackupPath.Trim().Length = 0 Then strBackupPath = "无"
+                Process.Start(strDirectory & "\PriveNia.exe", ArgumentList(strPath, strBackupPath, strUpdateFileName, strUploadToServer, strServerPath))
                 Return True
             Else
                 MsgBox("未找到文件 PriveNia.exe,不能进行自动升级!", MsgBoxStyle.Critical, "系统提示")
