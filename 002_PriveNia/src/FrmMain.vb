@@ -9,7 +9,7 @@ Public Class FrmMain
     Private strUpdatePath As String = String.Empty
     Private strAppName As String = String.Empty
 
-    Private Sub frmFileDown_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
+    Private Sub FrmMain_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         If MsgBox("确定要取消升级吗?", MsgBoxStyle.Question + MsgBoxStyle.YesNo + MsgBoxStyle.DefaultButton2, "系统提示") = MsgBoxResult.Yes Then
             End
         Else
@@ -18,7 +18,7 @@ Public Class FrmMain
         End If
     End Sub
 
-    Private Sub frmFileDown_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub FrmMain_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Try
             '处理升级信息,判断服务器上文件路径,自动升级
             If (strRemotePath.Trim.Length = 0) Or (strRemotePath.Trim = "无") Then
@@ -66,7 +66,7 @@ Public Class FrmMain
         End If
     End Sub
 
-    Public Delegate Sub DownLaodTextDg(ByVal length As Long, ByVal position As Integer, ByVal percent As Integer, ByVal speed As Double, ByVal IsDownLoad As Boolean)
+    Public Delegate Sub DownLoadTextDg(ByVal length As Long, ByVal position As Integer, ByVal percent As Integer, ByVal speed As Double, ByVal IsDownLoad As Boolean)
     Public Delegate Sub UploadTextDg(ByVal percent As Integer)
     Public Delegate Sub DecompressionTextDg(ByVal percent As Integer)
     Public Delegate Sub CloseTextDg(ByVal percent As Integer)
@@ -76,8 +76,8 @@ Public Class FrmMain
         Try
             Dim delegateUpload As New UploadTextDg(AddressOf Me.UploadText)
             Dim delegateDecompression As New DecompressionTextDg(AddressOf Me.DecompressionText)
-            Dim delegateClose As New DecompressionTextDg(AddressOf Me.CloseText)
-            Dim delegateCopy As New DecompressionTextDg(AddressOf Me.CopyText)
+            Dim delegateClose As New CloseTextDg(AddressOf Me.CloseText)
+            Dim delegateCopy As New CopyTextDg(AddressOf Me.CopyText)
 
             '旧版本升级路径
             Dim oldUpdatePath As String = Application.StartupPath + "\"
@@ -122,9 +122,9 @@ Public Class FrmMain
             Dim processList As System.Diagnostics.Process() = System.Diagnostics.Process.GetProcesses
             Me.Invoke(delegateClose, 30)
 
-            For Each ProcessThread As System.Diagnostics.Process In processList
-                If ProcessThread.ProcessName.ToUpper = strAppName Then
-                    ProcessThread.Kill()
+            For Each runningProcess As System.Diagnostics.Process In processList
+                If runningProcess.ProcessName.ToUpper = strAppName Then
+                    runningProcess.Kill()
                 End If
             Next
             Me.Invoke(delegateClose, 50)
@@ -157,14 +157,14 @@ Public Class FrmMain
     Private Function uploadFile() As Boolean
         Try
             Me.Invoke(New MethodInvoker(Sub() lblInfo.Text = "正在上传文件: " & strFileName + " ,请稍后..."))
-            Dim delegate1 As New DownLaodTextDg(AddressOf Me.DownLoadText)
+            Dim delegate1 As New DownLoadTextDg(AddressOf Me.DownLoadText)
 
-            Dim uriString As New Uri(strServerPath + strFileName)
-            Dim myWebReq As HttpWebRequest = CType(WebRequest.Create(uriString), HttpWebRequest)
+            Dim uploadUri As New Uri(strServerPath + strFileName)
+            Dim myWebReq As HttpWebRequest = CType(WebRequest.Create(uploadUri), HttpWebRequest)
 
             Dim fs As New FileStream(strLocalPath, FileMode.Open, FileAccess.Read)
             Dim intLocalLength As Long = fs.Length '本地文件长度
-            Dim p As Integer = 0 '辅助文件进度条的变量
+            Dim percent As Integer = 0 '辅助文件进度条的变量
             myWebReq.Timeout = 5 * 60 * 1000 '设置超时值为5分钟
             myWebReq.Method = "PUT"
             myWebReq.UseDefaultCredentials = True '使用系统默认的帐号信息
@@ -177,14 +177,14 @@ Public Class FrmMain
             Dim postStream As Stream = myWebReq.GetRequestStream
             Dim intLength As Long = 0
             Dim bContent(1024) As Byte
-            Dim zc As Integer = fs.Read(bContent, 0, bContent.Length)
-            While zc > 0
-                intLength = zc + intLength
-                postStream.Write(bContent, 0, zc)
-                zc = fs.Read(bContent, 0, bContent.Length)
+            Dim n As Integer = fs.Read(bContent, 0, bContent.Length)
+            While n > 0
+                intLength = n + intLength
+                postStream.Write(bContent, 0, n)
+                n = fs.Read(bContent, 0, bContent.Length)
 
-                p = CType(CType(intLength, Double) / CType(intLocalLength, Double) * 100, Integer)
-                Me.Invoke(delegate1, intLocalLength, CInt(intLength), p, 0, False)
+                percent = CInt(intLength / intLocalLength * 100)
+                Me.Invoke(delegate1, intLocalLength, CInt(intLength), percent, 0, False)
             End While
 
             fs.Close()
@@ -209,23 +209,23 @@ Public Class FrmMain
 
     Private Function downLoadFile(ByVal strDownLoadUrl As String) As Boolean
         Dim myWebResp As HttpWebResponse = Nothing
-        Dim readStream As Stream = Nothing
+        Dim localFileStream As Stream = Nothing
         Try
-            Dim delegate1 As New DownLaodTextDg(AddressOf Me.DownLoadText)
+            Dim delegate1 As New DownLoadTextDg(AddressOf Me.DownLoadText)
             Dim myWebReq As HttpWebRequest = CType(WebRequest.Create(strDownLoadUrl), HttpWebRequest)
             myWebResp = CType(myWebReq.GetResponse(), System.Net.HttpWebResponse)
 
             Dim t As System.Diagnostics.Stopwatch = New System.Diagnostics.Stopwatch()
-            Dim speend As Integer = 0 '保存进度条的变量
+            Dim percent As Integer = 0 '保存进度条的变量
             Dim speed As Double = -1 '保存速度
             Dim intLength As Long = myWebResp.ContentLength '获取要下载的文件的大小
             Me.Invoke(delegate1, intLength, 0, 0, 0, True)
 
             Dim mystream As Stream = myWebResp.GetResponseStream()
-            readStream = New FileStream(strLocalPath, FileMode.Create)
+            localFileStream = New FileStream(strLocalPath, FileMode.Create)
 
             Dim size As Long = 0 '保存长度
-            Dim zc As Long = 0 '辅助长度
+            Dim lastSize As Long = 0 '辅助长度
 
             Dim bContent(1024) As Byte
             Dim i As Integer = 0
@@ -233,15 +233,15 @@ Public Class FrmMain
             t.Start()
             While n > 0
                 size = n + size
-                readStream.Write(bContent, 0, n)
+                localFileStream.Write(bContent, 0, n)
                 i = i + 1
 
                 If i = 200 Then
                     t.Stop()
-                    speed = (size - zc) / (t.ElapsedMilliseconds / 1000) '主要观察到下载速度的变动很快 
-                    If intLength > 0 Then speend = CType(CType(size, Double) / CType(intLength, Double) * 100, Integer) '服务器未给出长度(-1)时不计算进度
-                    Me.Invoke(delegate1, intLength, CInt(size), speend, speed, True)
-                    zc = size
+                    speed = (size - lastSize) / (t.ElapsedMilliseconds / 1000) '主要观察到下载速度的变动很快 
+                    If intLength > 0 Then percent = CInt(size / intLength * 100) '服务器未给出长度(-1)时不计算进度
+                    Me.Invoke(delegate1, intLength, CInt(size), percent, speed, True)
+                    lastSize = size
                     i = 0
                     t.Reset()
                     t.Start()
@@ -250,7 +250,7 @@ Public Class FrmMain
             End While
 
             Me.Invoke(delegate1, intLength, CInt(size), 100, 0, True)
-            readStream.Close()
+            localFileStream.Close()
             mystream.Close()
             Return True
         Catch ex As Exception
@@ -258,7 +258,7 @@ Public Class FrmMain
             Return False
         Finally
             '下载中途出错时也关闭文件和响应, 备用路径才能重新写入同一文件
-            If readStream IsNot Nothing Then readStream.Close()
+            If localFileStream IsNot Nothing Then localFileStream.Close()
             If myWebResp IsNot Nothing Then myWebResp.Close()
         End Try
     End Function
@@ -406,13 +406,13 @@ Public Class FrmMain
             Dim FilePath As String = Application.StartupPath + "\"
 
             Dim FileName As String = "Error.txt"
-            Dim File As String = FilePath + FileName
+            Dim errorFile As String = FilePath + FileName
 
-            If Not System.IO.File.Exists(File) Then
-                System.IO.File.WriteAllText(File, "", Encoding.GetEncoding("gb2312"))
+            If Not System.IO.File.Exists(errorFile) Then
+                System.IO.File.WriteAllText(errorFile, "", Encoding.GetEncoding("gb2312"))
             End If
 
-            Using sw As New StreamWriter(File, True)
+            Using sw As New StreamWriter(errorFile, True)
                 sw.WriteLine("*****************************************************************************************************")
                 sw.WriteLine("Module      ：" & Modu + NewLine)
                 sw.WriteLine("DateTime    ：" & Now & NewLine)
